@@ -87,6 +87,7 @@ Public Class FormTests
         grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("CategoryName")
         grid.BeginEdit(True)
         grid.EditingControl.Text = "Snacks"
+        grid.CurrentCell = grid.Rows(0).Cells("CategoryName")
         Save()
         Dim snacks = controller.View.CategorySource.Last()
         Assert.Equal("Snacks", LibraryTests.ReadCategory(snacks.CategoryID).CategoryName)
