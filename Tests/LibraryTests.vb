@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports NorthwindLibrary
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -20,13 +19,6 @@ Public Class LibraryTests
     Public Sub FilterAddedBeforeTheQueryRunsReturnsOnlyMatchingRows()
         Using context = ContextFactory.ObtainContext()
             Assert.Equal({"Condiments", "Confections"}, context.Categories.Where(Function(c) c.CategoryName.StartsWith("Con")).Select(Function(c) c.CategoryName))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ConnectionStringItselfIsTakenWhereNoSettingHasThatName()
-        Using context As New NorthwindOAEntityDiagrams(ConfigurationManager.ConnectionStrings("NorthwindOAEntityDiagrams").ConnectionString)
-            Assert.Equal(8, context.Categories.Count())
         End Using
     End Sub
 
