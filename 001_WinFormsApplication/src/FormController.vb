@@ -6,7 +6,7 @@ Imports Telerik.OpenAccess
 
 Public Class FormController
 
-    Dim view_Renamed As CategoryForm
+    Dim _view As CategoryForm
     Dim context As NorthwindOAEntityDiagrams
 
     Public Sub New()
@@ -21,10 +21,10 @@ Public Class FormController
 
     Public ReadOnly Property View() As CategoryForm
         Get
-            If view_Renamed Is Nothing Then
-                view_Renamed = New CategoryForm()
+            If _view Is Nothing Then
+                _view = New CategoryForm()
             End If
-            Return view_Renamed
+            Return _view
         End Get
     End Property
 
