@@ -76,9 +76,9 @@ Public Class FormController
             ' here or in SaveChanges is shown to the user.
             View.EndEdit()
             context.SaveChanges()
-            Dim result As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show("Changes were successfully saved.", "Result", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Information)
+            System.Windows.Forms.MessageBox.Show("Changes were successfully saved.", "Result", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Information)
         Catch ex As Exception
-            Dim result As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show(String.Format("An error occurred during the save operation:" & vbLf & "{0}", ex.Message), "Result", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show(String.Format("An error occurred during the save operation:" & vbLf & "{0}", ex.Message), "Result", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Error)
         End Try
     End Sub
 
